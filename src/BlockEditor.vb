@@ -68,11 +68,7 @@ Public Class BlockEditor
             ' ElementAt. An empty result leaves the form's previous tBlockRefList in place.
             If List.Count > 0 Then
                 For Each block As KeyValuePair(Of String, Carpet) In List
-                    If block.Value.Name.Length > 0 Then
-                        pAppForm.LB_Blocks.Items.Add(block.Value.Name)
-                    Else
-                        pAppForm.LB_Blocks.Items.Add(block.Value.ID)
-                    End If
+                    pAppForm.LB_Blocks.Items.Add(block.Key)
                 Next
                 '//set public list
                 pAppForm.tBlockRefList = List
