@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -35,7 +36,7 @@ Public MustInherit Class FormTest
         Return Form
     End Function
 
-    Protected ReadOnly Property Drawing As Autodesk.AutoCAD.DatabaseServices.Database
+    Protected ReadOnly Property Drawing As Database
         Get
             Return Core.Application.DocumentManager.MdiActiveDocument.Database
         End Get
@@ -44,6 +45,30 @@ Public MustInherit Class FormTest
     Protected Function Carpet(key As String) As BlockEditor.Carpet
         Return Form.tBlockRefList(key)
     End Function
+
+    Protected Function Opened(id As ObjectId) As DBObject
+        Return Drawing.TransactionManager.StartTransaction().GetObject(id, OpenMode.ForRead)
+    End Function
+
+    Protected Function LayoutNames() As List(Of String)
+        Return CType(Opened(Drawing.LayoutDictionaryId), DBDictionary).Cast(Of DBDictionaryEntry)().Select(Function(e) e.Key).ToList()
+    End Function
+
+    Protected Function LayoutNamed(name As String) As Layout
+        Return CType(Opened(LayoutManager.Current.GetLayoutId(name)), Layout)
+    End Function
+
+    ''' <summary>The viewports of a layout's paper space after its overall one.</summary>
+    Protected Function Viewports(layoutName As String) As List(Of Viewport)
+        Dim space As IEnumerable = CType(Opened(LayoutNamed(layoutName).BlockTableRecordId), IEnumerable)
+        Return space.Cast(Of ObjectId)().Select(Function(id) Opened(id)).OfType(Of Viewport)().Skip(1).ToList()
+    End Function
+
+    ''' <summary>Imports the template's layouts as the user does: path typed, button pressed.</summary>
+    Protected Sub ImportTemplate()
+        Form.TB_LayoutsPath.Text = Template
+        Form.B_ImportLayouts.PerformClick()
+    End Sub
 
     Private Shared Function Field(target As Object, name As String) As Object
         Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
