@@ -101,7 +101,12 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
         Friend Number As Long
         Friend Db As Database
         Friend HandleValue As Long
-        Public Property IsErased As Boolean
+        Friend Erased As Boolean
+        Public ReadOnly Property IsErased As Boolean
+            Get
+                Return Erased
+            End Get
+        End Property
         Friend Overridable ReadOnly Property DxfName As String
             Get
                 Return ""
@@ -453,9 +458,9 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
         Public Sub DeleteLayout(name As String)
             Dim found As Layout = Db.FindLayout(name)
             Db.Layouts.Remove(found)
-            found.IsErased = True
-            found.Space.IsErased = True
-            found.Space.Entities.ForEach(Sub(e) e.IsErased = True)
+            found.Erased = True
+            found.Space.Erased = True
+            found.Space.Entities.ForEach(Sub(e) e.Erased = True)
             If found.LayoutName = Db.CurrentLayout Then Db.CurrentLayout = "Model"
         End Sub
         Public ReadOnly Property LayoutCount As Integer

@@ -1,3 +1,4 @@
+Imports System.Configuration
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
@@ -21,7 +22,10 @@ Public MustInherit Class FormTest
     Protected Form As F_DynBlock
 
     Protected Sub New()
-        TORTERIO.My.MySettings.Default.Reset()
+        ' Settings.Reset keeps what a former run saved under Mono, so each default is put back here.
+        For Each setting As SettingsProperty In TORTERIO.My.MySettings.Default.Properties
+            TORTERIO.My.MySettings.Default(setting.Name) = Convert.ChangeType(setting.DefaultValue, setting.PropertyType)
+        Next
         ' The sample's carpets are named by their NAME attribute.
         TORTERIO.My.MySettings.Default.DisplayName = "NAME"
         Console.SetOut(CommandLine)
@@ -71,7 +75,11 @@ Public MustInherit Class FormTest
     End Sub
 
     Private Shared Function Field(target As Object, name As String) As Object
-        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+        Dim type As Type = target.GetType()
+        While type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance) Is Nothing
+            type = type.BaseType
+        End While
+        Return type.GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
     End Function
 
     ''' <summary>
