@@ -56,9 +56,12 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
             Layouts.Add(created)
             Return created
         End Function
+        Friend Function FindLayer(name As String) As LayerTableRecord
+            Return Layers.FirstOrDefault(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase))
+        End Function
         ''' <summary>The layer of that name, added when missing.</summary>
         Friend Function GetLayer(name As String) As LayerTableRecord
-            Dim layer As LayerTableRecord = Layers.FirstOrDefault(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase))
+            Dim layer As LayerTableRecord = FindLayer(name)
             If layer Is Nothing Then
                 layer = New LayerTableRecord With {.Name = name}
                 layer.Register(Me)

@@ -401,11 +401,11 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
     Public Class LayerTable
         Inherits DBObject
         Public Function Has(name As String) As Boolean
-            Return Db.Layers.Any(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase))
+            Return Db.FindLayer(name) IsNot Nothing
         End Function
         Default Public ReadOnly Property Item(name As String) As ObjectId
             Get
-                Return Db.Layers.First(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase)).ObjectId
+                Return Db.FindLayer(name).ObjectId
             End Get
         End Property
     End Class
