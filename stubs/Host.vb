@@ -19,10 +19,11 @@ Public Module Host
             Console.Write("Befehl: ")
             Dim name As String = Console.ReadLine()
             If name Is Nothing Then Return 0
+            name = name.Trim()
+            If name.Length = 0 Then Continue Do
             Dim method As MethodInfo = Nothing
-            If name.Trim().Length = 0 Then Continue Do
-            If Not commands.TryGetValue(name.Trim(), method) Then
-                Console.WriteLine("Unbekannter Befehl """ & name.Trim().ToUpperInvariant() & """.")
+            If Not commands.TryGetValue(name, method) Then
+                Console.WriteLine("Unbekannter Befehl """ & name.ToUpperInvariant() & """.")
                 Continue Do
             End If
             Try
