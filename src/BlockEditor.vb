@@ -275,20 +275,17 @@ Public Class BlockEditor
                                     '//Zusatz Attribute checken
                                     If Not FilterAttributes Is Nothing AndAlso FilterAttributes.Count > 0 Then
                                         ' Only the tag is compared, never the attribute value.
-                                        ' With a single filter tag, a block passes once any of its
-                                        ' attributes has that tag. The tag is then removed, so
-                                        ' later attributes leave the result unchanged.
+                                        ' A found tag is removed; a block passes once every filter
+                                        ' tag is found among its attributes, in any order.
                                         For Each FilterAttr As String In FilterAttributes
                                             '//Ist der Wert für das Attribut leer?
                                             If AttRef.Tag.ToUpper = FilterAttr.ToUpper Then
-                                                FilterOK = True
                                                 TagName = FilterAttr
-                                            Else
-                                                FilterOK = False
                                                 Exit For
                                             End If
                                         Next
                                         FilterAttributes.Remove(TagName)
+                                        FilterOK = FilterAttributes.Count = 0
                                     End If
                                 End If
                             Next
@@ -464,7 +461,7 @@ Public Class BlockEditor
                             VpHeight = vp.Height
                             VpId = v
                             Valid = True
-                        Else
+                        ElseIf VpArea >= MaxVpArea Then
                             Valid = False
                         End If
                     Next

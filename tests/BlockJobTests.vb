@@ -73,6 +73,10 @@ Public Class BlockJobTests
         Form.TB_Filter1.Text = "ART"
         Form.B_RefreshCurrent.PerformClick()
         Assert.Equal({"Flur"}, Form.LB_Blocks.Items.Cast(Of String)())
+        ' Flur's attributes come as FARBE, ART; the tags given the other way round.
+        Form.TB_Filter2.Text = "FARBE"
+        Form.B_RefreshCurrent.PerformClick()
+        Assert.Equal({"Flur"}, Form.LB_Blocks.Items.Cast(Of String)())
         Form.TB_Filter1.Text = "NAME"
         Form.TB_Filter2.Text = "FARBE"
         Form.TB_LayerFilter.Text = "?ang"

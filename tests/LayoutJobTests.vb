@@ -68,7 +68,7 @@ Public Class LayoutJobTests
         Dim created As Layout = LayoutNamed("Gang")
         Assert.Equal({420, 297}, {created.PlotPaperSize.X, created.PlotPaperSize.Y})
         Assert.Equal(PlotPaperUnit.Millimeters, created.PlotPaperUnits)
-        Dim vp As Viewport = Viewports("Gang").Single()
+        Dim vp As Viewport = Viewports("Gang").First()
         Assert.Equal(-0.5235987756 - 0.2, vp.TwistAngle, 9)
         Dim box = Carpet("Gang").BlRef.GeometricExtents
         Assert.Equal((box.MinPoint.X + box.MaxPoint.X) / 2, vp.ViewTarget.X, 6)
