@@ -225,6 +225,8 @@ Public Class BlockEditor
                         Dim BlockExt As Extents3d = myTools.getExtents(BlockRef)
                         Length = BlockExt.MaxPoint.X - BlockExt.MinPoint.X
                         Width = BlockExt.MaxPoint.Y - BlockExt.MinPoint.Y
+                        ' The clone belongs to no database, so it is disposed here.
+                        BlockRef.Dispose()
                         ' Rounding to six decimals removes noise left by the inverse transform, so
                         ' 2999.9999999997 becomes 3000.
                         Length = Math.Round(Length, 6)
@@ -382,7 +384,12 @@ Public Class BlockEditor
     ''' </summary>
     Public Shared Function returnDWGDB(Path As String) As Database
         Dim tDB As Database = New Database
-        tDB.ReadDwgFile(Path, FileShare.Read, False, "")
+        Try
+            tDB.ReadDwgFile(Path, FileShare.Read, False, "")
+        Catch
+            tDB.Dispose()
+            Throw
+        End Try
         Return tDB
     End Function
 
@@ -413,6 +420,12 @@ Public Class BlockEditor
                     Dim CurrentLayout As myLayout = Nothing
                     Dim Valid As Boolean = True
                     Dim MaxVpArea As Double = 0.0
+                    ' Reset for each layout, so one without a floating viewport takes no values
+                    ' of the layout read before it.
+                    VpWidth = 0.0
+                    VpHeight = 0.0
+                    VpScale = 0.0
+                    VpId = ObjectId.Null
                     Dim PaperWidth As Double = tLayout.PlotPaperSize.X
                     Dim PaperHeight As Double = tLayout.PlotPaperSize.Y
                     Dim PaperArea As Double = PaperHeight * PaperWidth
@@ -466,11 +479,12 @@ Public Class BlockEditor
                         End If
                     Next
                     '//Papier muss größer als Ansichtsfenster sein
-                    If MaxVpArea > PaperArea OrElse VpHeight > PaperHeight OrElse VpWidth > PaperWidth Then
+                    ' A layout without a floating viewport has nothing to show a carpet in.
+                    If MaxVpArea = 0 OrElse MaxVpArea > PaperArea OrElse VpHeight > PaperHeight OrElse VpWidth > PaperWidth Then
                         ' fitsOnPaper skips layouts marked invalid here.
                         Valid = False
                     End If
-                    Dim Frozen As List(Of String) = getFrozenLayers(TrAct, VpId)
+                    Dim Frozen As List(Of String) = If(VpId.IsValid, getFrozenLayers(TrAct, VpId), New List(Of String))
                     CurrentLayout = New myLayout(LayoutName, VpHeight, VpWidth, PaperHeight, PaperWidth, VpScale, Valid, PaperScale, PaperUnits, Frozen)
                     Layouts.Add(LayoutName, CurrentLayout)
                 End If
@@ -637,7 +651,8 @@ Public Class BlockEditor
         Private pName As String
         ''' <summary>
         ''' Properties are shown in the form's property grid. BlRef is the reference opened in
-        ''' generateCarpetList's transaction; createLayout reopens it by Id in its own transaction.
+        ''' generateCarpetList's transaction; createLayout and zoomToObject reopen it by Id in their
+        ''' own transactions.
         ''' </summary>
         Private pColor As String
         Private pLength As Double = 0.0
@@ -969,7 +984,7 @@ Public Class BlockEditor
                     If TargetCarpetHeight <= Layout.Width AndAlso TargetCarpetLength <= Layout.Height Then '//Break solange länge breite nicht erfüllt sind
 
                         '//Size is OK=> suche das passende Layout mit der kleinsten Fläche:
-                        If TotalDifference = 0 Then
+                        If Available_Layout = "" Then
                             ' Best fit is the fitting layout with the least spare viewport area.
                             ' Because the test below is strictly smaller, the first of two equal
                             ' candidates is kept.
@@ -1253,6 +1268,7 @@ Public Class BlockEditor
                         Debug.Print("error: " & ex.Message)
                         ResultName = ""
                     Finally
+                        HostApplicationServices.WorkingDatabase = acCurDb
                         If Not SourceTrAct Is Nothing Then
                             SourceTrAct.Dispose() 'Waechter needs disposal
                             SourceTrAct = Nothing
@@ -1280,6 +1296,7 @@ Public Class BlockEditor
                     SourceTrAct.Dispose()
                     SourceTrAct = Nothing
                 End If
+                SourceDB.Dispose()
                 If Not DocLock Is Nothing Then
                     DocLock.Dispose()
                     DocLock = Nothing
@@ -1310,7 +1327,7 @@ Public Class BlockEditor
             Dim layoutMgr As LayoutManager = LayoutManager.Current
             layoutMgr.CurrentLayout = "model"
 
-            Dim _BlRef As BlockReference = TargetBlRef.BlRef
+            Dim _BlRef As BlockReference = TryCast(Trans.GetObject(TargetBlRef.BlRef.Id, OpenMode.ForRead), BlockReference)
             If Commands.isDebugON Then
                 TORTERIOAcConn.AcSendMessage("zoomToObject ==> (1 found " & _BlRef.ToString & ")", True, False, True)
             End If

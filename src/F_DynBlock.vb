@@ -167,9 +167,9 @@ Public Class F_DynBlock
     Private Sub B_ImportLayouts_Click(sender As Object, e As EventArgs) Handles B_ImportLayouts.Click
         Dim layoutPath As String = TB_LayoutsPath.Text
         pLayoutDict = Nothing
+        LB_Layouts.Items.Clear()
 
         If layoutPath.EndsWith(".dwg") Then
-            LB_Layouts.Items.Clear()
             ' Is DWG
             If Commands.isDebugON Then AcSendMessage("B_ImportLayouts_Click ==> (1 " & layoutPath.ToString & ")", True, False, True)
             Dim tmpLayouts = importLayouts(layoutPath)
@@ -433,9 +433,9 @@ Public Class F_DynBlock
             Dim layoutPath As String = TB_LayoutsPath.Text
             ' Same steps as B_ImportLayouts_Click. Keep the two in step.
             pLayoutDict = Nothing
+            LB_Layouts.Items.Clear()
 
             If layoutPath.EndsWith(".dwg") Then
-                LB_Layouts.Items.Clear()
                 ' Is DWG
                 Dim tmpLayouts = importLayouts(layoutPath)
                 If tmpLayouts IsNot Nothing Then

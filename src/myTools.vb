@@ -18,7 +18,8 @@ Public Class myTools
         If Not ents Is Nothing AndAlso ents.Count > 0 Then
             For Each obj As Entity In ents
 
-                Dim oName As String = obj.GetType().Name
+                ' Dimension is only a base class, so each concrete dimension is taken by it.
+                Dim oName As String = If(TypeOf obj Is Dimension, GetType(Dimension).Name, obj.GetType().Name)
                 Select Case (oName)
                     Case (GetType(DBText).Name)
                     Case (GetType(MText).Name)

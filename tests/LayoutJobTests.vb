@@ -8,7 +8,7 @@ Public Class LayoutJobTests
     Public Sub ImportLayouts_ListsTheTemplatesPaperLayoutsWithTheirLargestViewport()
         Start()
         ImportTemplate()
-        Assert.Equal({"A3", "A4", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
+        Assert.Equal({"A3", "A4", "Deckblatt", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
         Form.LB_Layouts.SelectedItem = "A3"
         Dim a3 As BlockEditor.myLayout = Form.PG_Layout.SelectedObject
         Assert.Equal({380, 260, 420, 297, 0.02, 1}, {a3.Width, a3.Height, a3.PaperWidth, a3.PaperHeight, a3.VPScale, a3.PaperScale})
@@ -17,13 +17,21 @@ Public Class LayoutJobTests
         Assert.Equal({"Moebel", "Bemassung"}, a3.Frozen)
         Form.LB_Layouts.SelectedItem = "Zu_klein"
         Assert.False(Form.PG_Layout.SelectedObject.Valid)
+        ' Read after A4, the cover sheet takes none of A4's viewport.
+        Form.LB_Layouts.SelectedItem = "Deckblatt"
+        Dim cover As BlockEditor.myLayout = Form.PG_Layout.SelectedObject
+        Assert.Equal({0, 0, 0}, {cover.Width, cover.Height, cover.VPScale})
+        Assert.False(cover.Valid)
+        Assert.Empty(cover.Frozen)
     End Sub
 
     <Fact>
-    Public Sub ImportLayouts_WrongTypeOrMissingFile_SaysSo()
+    Public Sub ImportLayouts_WrongTypeOrMissingFile_SaysSo_AndEmptiesTheList()
         Start()
+        ImportTemplate()
         Form.TB_LayoutsPath.Text = Template.Replace(".dwg", ".dxf")
         Assert.Equal({"Falscher Datei-Typ"}, Messages(Sub() Form.B_ImportLayouts.PerformClick()))
+        Assert.Empty(Form.LB_Layouts.Items)
         Form.TB_LayoutsPath.Text = Template.Replace("Vorlage", "Fehlt")
         Assert.Equal({"Keine Layouts gefunden"}, Messages(Sub() Form.B_ImportLayouts.PerformClick()))
     End Sub
@@ -33,7 +41,10 @@ Public Class LayoutJobTests
         Start()
         Assert.Empty(Messages(Sub() Form.B_FileBrowser.PerformClick(), Template))
         Assert.Equal(Template, Form.TB_LayoutsPath.Text)
-        Assert.Equal({"A3", "A4", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
+        Assert.Equal({"A3", "A4", "Deckblatt", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
+        Dim notADrawing As String = GetType(FormTest).Assembly.Location
+        Assert.Equal({"Falscher Datei-Typ"}, Messages(Sub() Form.B_FileBrowser.PerformClick(), notADrawing))
+        Assert.Empty(Form.LB_Layouts.Items)
     End Sub
 
     <Fact>
@@ -81,6 +92,10 @@ Public Class LayoutJobTests
         Form.B_CreateLayout.PerformClick()
         Assert.Equal({"Gang", "Model"}, LayoutNames())
         Assert.Single(Form.tCreatedLayouts)
+        ' A drawing without the layout fails, and the current drawing stays the working database.
+        Form.TB_LayoutsPath.Text = Template.Replace("Vorlage", "Wohnung")
+        Assert.Equal({"Fehler beim Erstellen des Layouts"}, Messages(Sub() Form.B_CreateLayout.PerformClick()))
+        Assert.Same(Drawing, HostApplicationServices.WorkingDatabase)
     End Sub
 
     <Fact>
@@ -138,6 +153,6 @@ Public Class LayoutJobTests
         TORTERIO.My.MySettings.Default.SourceDWG = Template
         Start()
         Assert.Equal(Template, Form.TB_LayoutsPath.Text)
-        Assert.Equal({"A3", "A4", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
+        Assert.Equal({"A3", "A4", "Deckblatt", "Zu_klein"}, Form.LB_Layouts.Items.Cast(Of String)())
     End Sub
 End Class
