@@ -18,7 +18,7 @@ Public Class myTools
         If Not ents Is Nothing AndAlso ents.Count > 0 Then
             For Each obj As Entity In ents
 
-                ' Dimension is only a base class, so each concrete dimension is taken by it.
+                ' Dimension is only a base class: every concrete dimension is skipped under its name.
                 Dim oName As String = If(TypeOf obj Is Dimension, GetType(Dimension).Name, obj.GetType().Name)
                 Select Case (oName)
                     Case (GetType(DBText).Name)
