@@ -171,7 +171,7 @@ Public Class F_DynBlock
 
         If layoutPath.EndsWith(".dwg") Then
             ' Is DWG
-            If Commands.isDebugON Then AcSendMessage("B_ImportLayouts_Click ==> (1 " & layoutPath.ToString & ")", True, False, True)
+            If Commands.isDebugON Then AcSendMessage("B_ImportLayouts_Click ==> (1 " & layoutPath & ")", True, False, True)
             Dim tmpLayouts = importLayouts(layoutPath)
             If tmpLayouts IsNot Nothing Then
                 If Commands.isDebugON Then AcSendMessage("B_ImportLayouts_Click ==> (2 found)", True, False, True)
@@ -217,7 +217,7 @@ Public Class F_DynBlock
                     ElseIf layout = "NoValues" Then
                         If Commands.isDebugON Then AcSendMessage("Blockbreite/laenge fehlt", True, False, True)
                     Else
-                        If Commands.isDebugON Then AcSendMessage("LB_Blocks_SelectedIndexChanged ==> (3 '" & layout.ToString & "')", True, False, True)
+                        If Commands.isDebugON Then AcSendMessage("LB_Blocks_SelectedIndexChanged ==> (3 '" & layout & "')", True, False, True)
                         ' Selecting the layout raises LB_Layouts_SelectedIndexChanged, which
                         ' refreshes the layout details.
                         LB_Layouts.SelectedItem = layout
@@ -287,7 +287,7 @@ Public Class F_DynBlock
             MsgBox("Keine Blöcke oder Layouts gefunden")
             Return
         End If
-        Dim failIndex As New List(Of String)
+        Dim failedBlocks As New List(Of String)
         Dim eflag As Boolean = False
         If Commands.isDebugON Then AcSendMessage("B_CreateAllLayouts_Click ==> (1)", True, False, True)
         For i As Integer = 0 To LB_Blocks.Items.Count - 1
@@ -315,7 +315,7 @@ Public Class F_DynBlock
             If layoutString.Length <= 0 Then
                 ' Failures are collected so one message can list every block at the end rather
                 ' than stopping the loop.
-                failIndex.Add(LB_Blocks.SelectedItem.ToString)
+                failedBlocks.Add(LB_Blocks.SelectedItem.ToString)
                 eflag = True
             Else
                 If Commands.isDebugON Then AcSendMessage("B_CreateAllLayouts_Click ==> (2 success: " & index.ToString & "-->" & LB_Layouts.SelectedItem.ToString & ")", True, False, True)
@@ -325,7 +325,7 @@ Public Class F_DynBlock
             End If
         Next
         If eflag Then
-            MsgBox("Fehler beim Erstellen der Layouts für folgende Blöcke: " & String.Join(", ", failIndex))
+            MsgBox("Fehler beim Erstellen der Layouts für folgende Blöcke: " & String.Join(", ", failedBlocks))
         End If
         Return
     End Sub
@@ -463,8 +463,8 @@ Public Class F_DynBlock
             If Commands.isDebugON Then AcSendMessage("B_Zoom_Click ==> (1)", True, False, True)
             ' Looks the block up by key. The list box items are the tBlockRefList keys, so this
             ' matches the positional lookup used when creating layouts.
-            Dim tmpKey As Carpet = tBlockRefList(LB_Blocks.SelectedItem.ToString)
-            If zoomToObject(tmpKey) Then
+            Dim tmpCarpet As Carpet = tBlockRefList(LB_Blocks.SelectedItem.ToString)
+            If zoomToObject(tmpCarpet) Then
                 If Commands.isDebugON Then AcSendMessage("B_Zoom_Click ==> (2 found)", True, False, True)
             Else
                 MsgBox("Fehler beim Zoomen")
@@ -483,10 +483,10 @@ Public Class F_DynBlock
         If LB_Blocks.SelectedIndex >= 0 Then
             If Commands.isDebugON Then AcSendMessage("B_JumpToLayout_Click ==> (1)", True, False, True)
             Dim cName As String = LB_Blocks.SelectedItem.ToString
-            Dim tmpKey As Carpet = tBlockRefList(cName)
+            Dim tmpCarpet As Carpet = tBlockRefList(cName)
             ' A False return means no layout has been created for this block yet, and nothing is
             ' shown.
-            If redirectLayout(tmpKey) Then
+            If redirectLayout(tmpCarpet) Then
                 If Commands.isDebugON Then AcSendMessage("B_JumpToLayout_Click ==> (2)", True, False, True)
             End If
         End If
