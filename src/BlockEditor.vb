@@ -516,13 +516,10 @@ Public Class BlockEditor
         Private pValid As Boolean
         Private pFrozen As List(Of String)
 
-        ''' <summary>
-        ''' The Length argument is stored as the viewport width.
-        ''' </summary>
-        Public Sub New(Name As String, Height As Double, Length As Double, PaperHeight As Double, PaperWidth As Double, VPScale As Double, Valid As Boolean, Optional PaperScale As Double = 1.0, Optional PaperUnits As String = "", Optional Frozen As List(Of String) = Nothing)
+        Public Sub New(Name As String, Height As Double, Width As Double, PaperHeight As Double, PaperWidth As Double, VPScale As Double, Valid As Boolean, Optional PaperScale As Double = 1.0, Optional PaperUnits As String = "", Optional Frozen As List(Of String) = Nothing)
             Me.pName = Name
             Me.pHeight = Height
-            Me.pWidth = Length
+            Me.pWidth = Width
             Me.pPaperHeight = PaperHeight
             Me.pPaperWidth = PaperWidth
             Me.pPaperScale = PaperScale
@@ -958,13 +955,13 @@ Public Class BlockEditor
             End If
             For Each Layout As myLayout In LayoutDict.Values
                 Dim LayoutSize As Double = Layout.Height * Layout.Width
-                ' The names are crossed, but the checks below compare carpet Length against
-                ' viewport Width and carpet Width against viewport Height. Length 4000, Width 3000
-                ' at VPScale 0.01 must fit a viewport at least 40 wide and 30 high. No turned fit
-                ' is tried, so a carpet that fits only at 90 degrees is rejected.
-                Dim TargetCarpetLength As Double = CurrentCarpet.Width * Layout.VPScale
-                Dim TargetCarpetHeight As Double = CurrentCarpet.Length * Layout.VPScale '//Länge und Breite im layout = [carpet] 1:1
-                Dim TargetCarpetSize As Double = TargetCarpetHeight * TargetCarpetLength
+                ' The checks below compare carpet Length against viewport Width and carpet Width
+                ' against viewport Height. Length 4000, Width 3000 at VPScale 0.01 must fit a
+                ' viewport at least 40 wide and 30 high. No turned fit is tried, so a carpet that
+                ' fits only at 90 degrees is rejected.
+                Dim TargetCarpetWidth As Double = CurrentCarpet.Width * Layout.VPScale
+                Dim TargetCarpetLength As Double = CurrentCarpet.Length * Layout.VPScale '//Länge und Breite im layout = [carpet] 1:1
+                Dim TargetCarpetSize As Double = TargetCarpetLength * TargetCarpetWidth
 
                 If TargetCarpetSize > LayoutSize Then
                     Continue For
@@ -981,7 +978,7 @@ Public Class BlockEditor
                 If TargetCarpetSize <= LayoutSize Then
                     'Kleiner als vorgabe
                     'target carpet length und breite (am vp) müssen zwingend kleiner sein als das Ansichtsfenster
-                    If TargetCarpetHeight <= Layout.Width AndAlso TargetCarpetLength <= Layout.Height Then '//Break solange länge breite nicht erfüllt sind
+                    If TargetCarpetLength <= Layout.Width AndAlso TargetCarpetWidth <= Layout.Height Then '//Break solange länge breite nicht erfüllt sind
 
                         '//Size is OK=> suche das passende Layout mit der kleinsten Fläche:
                         If Available_Layout = "" Then
@@ -1027,8 +1024,7 @@ Public Class BlockEditor
         If Not pAppForm.CB_Overwrite.Checked = True Then
             Overwrite = False
         End If
-        Dim tmp_layouts As New Dictionary(Of String, Carpet)
-        tmp_layouts = pAppForm.tCreatedLayouts
+        Dim tmp_layouts As Dictionary(Of String, Carpet) = pAppForm.tCreatedLayouts
         Try
 
             Dim acDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
@@ -1311,7 +1307,7 @@ Public Class BlockEditor
     End Function
 
     '//zoom to object/carpet
-    Public Shared Function zoomToObject(TargetBlRef As Carpet) As Boolean
+    Public Shared Function zoomToObject(TargetCarpet As Carpet) As Boolean
         ' Shows the block in model space with a margin and highlights it. Returns False on error.
         Dim val As Boolean = True
         Dim acDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
@@ -1327,7 +1323,7 @@ Public Class BlockEditor
             Dim layoutMgr As LayoutManager = LayoutManager.Current
             layoutMgr.CurrentLayout = "model"
 
-            Dim _BlRef As BlockReference = TryCast(Trans.GetObject(TargetBlRef.BlRef.Id, OpenMode.ForRead), BlockReference)
+            Dim _BlRef As BlockReference = TryCast(Trans.GetObject(TargetCarpet.BlRef.Id, OpenMode.ForRead), BlockReference)
             If Commands.isDebugON Then
                 TORTERIOAcConn.AcSendMessage("zoomToObject ==> (1 found " & _BlRef.ToString & ")", True, False, True)
             End If
@@ -1370,7 +1366,7 @@ Public Class BlockEditor
 
 
     '//wechsel layout
-    Public Shared Function redirectLayout(TargetBlRef As Carpet) As Boolean
+    Public Shared Function redirectLayout(TargetCarpet As Carpet) As Boolean
         ' Switches to the first recorded layout made for the same block reference. Returns False
         ' when none was recorded or the switch fails.
         Dim val As Boolean = True
@@ -1379,7 +1375,7 @@ Public Class BlockEditor
         For Each lbRef As KeyValuePair(Of String, Carpet) In pAppForm.tCreatedLayouts
 
             '//bereits erstellte layouts..
-            If lbRef.Value.BlRef = TargetBlRef.BlRef Then
+            If lbRef.Value.BlRef = TargetCarpet.BlRef Then
                 layoutname = lbRef.Key
                 layout_found = True
                 Exit For
