@@ -934,9 +934,7 @@ Public Class BlockEditor
         '//Get current carpet (block) to fit to layout(s)
         '////////////////////////////////////////////////
         Dim CurrentCarpet = CarpetList.ElementAt(BlockIndex).Value
-        Dim CarpetSize As Double
         If CurrentCarpet.Length > 0 AndAlso CurrentCarpet.Width > 0 Then
-            CarpetSize = CurrentCarpet.Width * CurrentCarpet.Length
             If Commands.isDebugON Then
                 TORTERIOAcConn.AcSendMessage("fitsOnPaper ==> (1)", True, False, True)
             End If
@@ -1029,7 +1027,6 @@ Public Class BlockEditor
 
             Dim acDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
             Dim acCurDb As Database = acDoc.Database
-            Dim ed As Editor = acDoc.Editor
 
 
             '//Lese Layout
