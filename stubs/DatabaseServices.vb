@@ -1,5 +1,5 @@
 ' Stand-in for AutoCAD's Autodesk.AutoCAD.DatabaseServices: the objects of a drawing read from the
-' stand-in's text format (see README and DwgFile.vb), with only the members that src/ calls.
+' stand-in's text format (see README and Database.vb), with only the members that src/ calls.
 Imports System.Text.RegularExpressions
 Imports Autodesk.AutoCAD.Geometry
 
@@ -288,7 +288,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
                 Dim boxes = parts.OfType(Of Line)().Select(Function(l) l.GeometricExtents).ToList()
                 If boxes.Count = 0 Then Return MyBase.GeometricExtents
                 Dim result As Extents3d = boxes(0)
-                For Each box In boxes
+                For Each box In boxes.Skip(1)
                     result.AddExtents(box)
                 Next
                 Return result
